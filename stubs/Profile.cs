@@ -31,7 +31,7 @@ namespace wyProfile
         {
             IniData data = Load(path);
             data[section][key] = value;
-            mParser.WriteFile(path, data, Encoding.UTF8);
+            mParser.WriteFile(path, data, new UTF8Encoding(false));
         }
 
         public void WriteIntValue(string section, string key, int value, string path)

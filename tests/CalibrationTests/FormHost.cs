@@ -21,6 +21,7 @@ namespace CalibrationTests
         {
             Environment.CurrentDirectory = Dir;
             SetStatic("mRunDir", Dir + "\\");
+            SetStatic("mAppUrl", "http://127.0.0.1:1/");
             beforeStart?.Invoke();
             Form = new calibration.calibration();
             Form.Show();
