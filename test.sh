@@ -13,8 +13,8 @@ sensor=$!
 for i in $(seq 300); do [ -e /dev/ttyUSB9 ] && break; sleep 0.2; done
 runner=${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 export MONO_IOMAP=all
-mono "$runner" tests/VbTests/bin/Debug/net48/VbTests.dll -parallel none
+timeout 900 mono "$runner" tests/VbTests/bin/Debug/net48/VbTests.dll -parallel none
 status=$?
-LD_PRELOAD=$PWD/stubs/bin/ptyfix.so mono "$runner" tests/CalibrationTests/bin/Debug/net48/CalibrationTests.dll -parallel none || status=1
+LD_PRELOAD=$PWD/stubs/bin/ptyfix.so timeout 900 mono "$runner" tests/CalibrationTests/bin/Debug/net48/CalibrationTests.dll -parallel none || status=1
 kill $sensor
 exit $status
