@@ -14,7 +14,6 @@ namespace wyUart
         private readonly SerialPort mPort;
         private readonly RecvCallBack mCallBack;
         private readonly object mSync = new object();
-        private volatile bool mWaiting;
 
         public Uart(SerialPort port, RecvCallBack callBack)
         {
@@ -44,7 +43,7 @@ namespace wyUart
             {
                 while (mPort.IsOpen)
                 {
-                    if (!mWaiting) Receive();
+                    Receive();
                     Thread.Sleep(20);
                 }
             }) { IsBackground = true }.Start();
@@ -79,7 +78,6 @@ namespace wyUart
         public string WaitReceDataString(int ms)
         {
             string text = "";
-            mWaiting = true;
             lock (mSync)
             {
                 DateTime end = DateTime.Now.AddMilliseconds(ms);
@@ -89,7 +87,6 @@ namespace wyUart
                     else Thread.Sleep(10);
                 }
             }
-            mWaiting = false;
             return text;
         }
     }

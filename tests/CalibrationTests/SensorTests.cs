@@ -43,6 +43,15 @@ namespace CalibrationTests
             Assert.True(FormHost.Until(() => Box(channel + "_value").Text == value, 5000), channel + " " + Box(channel + "_value").Text);
         }
 
+        // A value makes the channel read it; an empty box clears the calibration back to the raw reading.
+        private void CalibrateThenClear(string channel, string value, string raw)
+        {
+            Calibrate(channel, value, "成功", Color.Green);
+            Reads(channel, value);
+            Calibrate(channel, "", "成功", Color.Green);
+            Reads(channel, raw);
+        }
+
         [Fact]
         public void OpenPortShowsLiveReadingsUntilItIsClosed()
         {
@@ -62,20 +71,14 @@ namespace CalibrationTests
         [Fact]
         public void TemperatureCalibrationSetsTheReadingAndAnEmptyValueClearsIt()
         {
-            Calibrate("t", "30.1", "成功", Color.Green);
-            Reads("t", "30.1");
-            Calibrate("t", "", "成功", Color.Green);
-            Reads("t", "24.6");
+            CalibrateThenClear("t", "30.1", "24.6");
             Assert.Contains("AT+SENOFFSET=0,0", host.Log);
         }
 
         [Fact]
         public void HumidityAndOxygenCalibration()
         {
-            Calibrate("h", "55.5", "成功", Color.Green);
-            Reads("h", "55.5");
-            Calibrate("h", "", "成功", Color.Green);
-            Reads("h", "48.2");
+            CalibrateThenClear("h", "55.5", "48.2");
             Calibrate("o", null, "成功", Color.Green);
             Reads("o", "20.9");
         }
