@@ -18,7 +18,7 @@ Public Class Form1
             If fbd.ShowDialog = Windows.Forms.DialogResult.OK Then
                 Dim files = fbd.FileNames
                 For Each file In files
-                    ' Selections accumulate across Browse clicks; the list is never cleared.
+                    ' Selections accumulate across Browse clicks until they are calibrated.
                     globalFiles.Add(file)
                 Next
             End If
@@ -41,28 +41,27 @@ Public Class Form1
                 filePath = file
                 fileName = IO.Path.GetFileNameWithoutExtension(filePath)
                 fileExtension = IO.Path.GetExtension(filePath)
-                ' Only the file name is kept, so the copy is written to the current working
-                ' directory rather than beside the source file.
-                Dim sw As IO.StreamWriter = New IO.StreamWriter(fileName & "_Calibrated" & fileExtension)
+                ' The copy is written beside the source file.
+                Dim sw As IO.StreamWriter = New IO.StreamWriter(IO.Path.Combine(IO.Path.GetDirectoryName(filePath), fileName & "_Calibrated" & fileExtension))
                 Dim sr As IO.StreamReader
                 sr = IO.File.OpenText(filePath)
+                charge_found = False
                 Do While sr.Peek <> -1
                     line_holder = sr.ReadLine()
-                    ' This flag is a form field and is not reset per file; only an END IONS line
-                    ' clears it.
+                    ' This flag is a form field; it is cleared at the start of each file and by an
+                    ' END IONS line.
                     If charge_found = True Then
                         If line_holder.Contains("END IONS") = False Then
                             largest_value = tb_largest_value.Text()
-                            ' Only the first two space-separated fields are used, and a shifted
-                            ' line keeps just these. With offset 0.5 and limit 1000, "500.25 1200"
+                            ' Only the first space- or tab-separated field is shifted; the rest of
+                            ' the line is kept. With offset 0.5 and limit 1000, "500.25 1200"
                             ' becomes "500.75 1200".
-                            partsArr = line_holder.Split(" ")
-                            ' A first field that is not a number raises a conversion error.
-                            double_value = partsArr(0)
+                            partsArr = line_holder.Split(" "c, ControlChars.Tab)
+                            ' A line whose first field is not a number is copied unchanged.
                             ' The limit is inclusive, so a value equal to it is shifted.
-                            If largest_value >= double_value Then
+                            If Double.TryParse(partsArr(0), double_value) AndAlso largest_value >= double_value Then
                                 double_value = double_value + tb_additive_value.Text()
-                                sw.WriteLine(double_value.ToString + " " + partsArr(1).ToString)
+                                sw.WriteLine(double_value.ToString + line_holder.Substring(partsArr(0).Length))
                             Else
                                 sw.WriteLine(line_holder)
                             End If
@@ -89,6 +88,7 @@ Public Class Form1
                 tb_largest_value.Enabled = True
                 lbl_processing.Visible = False
             Next
+            globalFiles.Clear()
             MessageBox.Show("File(s) Calibrated")
         End If
     End Sub

@@ -927,9 +927,12 @@ namespace calibration
                     bUpdated = mUpgrade.Upgrade_Download(mUpgradeExeUrl, mUpgradeName, mUpgradeName);
 
                     // 升级最新记录
-                    mProfile.WriteIntValue(INI_VER_SECTION, UPGRADE_VERCODE_KEY, newUpgradeVerCode, mRunDir + mIniName);
-                    mProfile.WriteStringValue(INI_VER_SECTION, UPGRADE_VERNAME_KEY,
-                        mProfile.ReadStringValue(INI_VER_SECTION, UPGRADE_VERNAME_KEY, mRunDir + mIniName_), mRunDir + mIniName);
+                    if (bUpdated)
+                    {
+                        mProfile.WriteIntValue(INI_VER_SECTION, UPGRADE_VERCODE_KEY, newUpgradeVerCode, mRunDir + mIniName);
+                        mProfile.WriteStringValue(INI_VER_SECTION, UPGRADE_VERNAME_KEY,
+                            mProfile.ReadStringValue(INI_VER_SECTION, UPGRADE_VERNAME_KEY, mRunDir + mIniName_), mRunDir + mIniName);
+                    }
                 }
 
                 if (SW_VER_CODE < mProfile.ReadIntValue(INI_VER_SECTION, APP_VERCODE_KEY, mRunDir + mIniName_))

@@ -76,12 +76,17 @@ namespace CalibrationTests
         }
 
         [Fact]
-        public void NewerUpgradeVersionDownloadsUpgradeExeAndRecordsIt()
+        public void NewerUpgradeVersionIsRecordedOnlyOnceUpgradeExeIsDownloaded()
         {
             served["/app/config.ini"] = "[VERSION]\r\nAppVerCode=3\r\nUpgradeVerCode=2\r\nUpgradeVerName=1.1\r\n";
-            served["/upgrade/upgrade.exe"] = "new upgrade";
             Start();
-            File.WriteAllText(Path.Combine(host.Dir, "config.ini"), "[VERSION]\r\nUpgradeVerCode=1\r\nUpgradeVerName=1.0\r\n");
+            string cached = "[VERSION]\r\nUpgradeVerCode=1\r\nUpgradeVerName=1.0\r\n";
+            File.WriteAllText(Path.Combine(host.Dir, "config.ini"), cached);
+            using (host.Answer("No")) Assert.True(Checked());
+            Assert.Equal(cached, File.ReadAllText(Path.Combine(host.Dir, "config.ini")));
+
+            served["/upgrade/upgrade.exe"] = "new upgrade";
+            host.Get<System.Windows.Forms.Timer>("timerCheckVer").Interval = 3000;
             using (host.Answer("No")) Assert.True(Checked());
 
             Assert.Empty(host.Messages);

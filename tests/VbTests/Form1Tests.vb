@@ -52,15 +52,27 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub CalibrateShiftsValuesUpToTheLimitInCopiesOfEveryChosenFile()
-        Browse(Source("a.mgf", "BEGIN IONS", "PEPMASS=500 100", "CHARGE=2+", "100.5 10 x", "1000 20", "1500.25 30", "END IONS",
-                      "99 1", "BEGIN IONS", "CHARGE=3+", "-2 5", "END IONS"))
+        Browse(Source("a.mgf", "BEGIN IONS", "PEPMASS=500 100", "CHARGE=2+", "RTINSECONDS=12", "", "100.5 10 x", "300" & vbTab & "4",
+                      "1000 20", "1500.25 30", "END IONS", "99 1", "BEGIN IONS", "CHARGE=3+", "-2 5", "END IONS"))
         Browse(Source("b.mgf", "CHARGE=1+", "200 5", "END IONS"))
         Calibrate("0.5", "1000")
 
         Assert.Equal("File(s) Calibrated", message)
-        Assert.Equal({"BEGIN IONS", "PEPMASS=500 100", "CHARGE=2+", "101 10", "1000.5 20", "1500.25 30", "END IONS",
-                      "99 1", "BEGIN IONS", "CHARGE=3+", "-1.5 5", "END IONS"}, IO.File.ReadAllLines(Path.Combine(dir, "a_Calibrated.mgf")))
-        Assert.Equal({"CHARGE=1+", "200.5 5", "END IONS"}, IO.File.ReadAllLines(Path.Combine(dir, "b_Calibrated.mgf")))
+        Assert.Equal({"BEGIN IONS", "PEPMASS=500 100", "CHARGE=2+", "RTINSECONDS=12", "", "101 10 x", "300.5" & vbTab & "4",
+                      "1000.5 20", "1500.25 30", "END IONS", "99 1", "BEGIN IONS", "CHARGE=3+", "-1.5 5", "END IONS"},
+                     IO.File.ReadAllLines(Path.Combine(dir, "in", "a_Calibrated.mgf")))
+        Assert.Equal({"CHARGE=1+", "200.5 5", "END IONS"}, IO.File.ReadAllLines(Path.Combine(dir, "in", "b_Calibrated.mgf")))
+    End Sub
+
+    <Fact>
+    Public Sub CalibratingAgainTakesOnlyTheFilesChosenSince()
+        Browse(Source("a.mgf", "CHARGE=2+", "100 1", "END IONS"))
+        Calibrate("0.5", "1000")
+        Browse(Source("b.mgf", "CHARGE=2+", "200 1", "END IONS"))
+        Calibrate("1", "1000")
+
+        Assert.Equal({"CHARGE=2+", "100.5 1", "END IONS"}, IO.File.ReadAllLines(Path.Combine(dir, "in", "a_Calibrated.mgf")))
+        Assert.Equal({"CHARGE=2+", "201 1", "END IONS"}, IO.File.ReadAllLines(Path.Combine(dir, "in", "b_Calibrated.mgf")))
     End Sub
 
     <Fact>
@@ -73,7 +85,7 @@ Public Class Form1Tests
         Assert.Equal("All Fields Required", message)
         Calibrate("0.5", "")
         Assert.Equal("All Fields Required", message)
-        Assert.Empty(Directory.GetFiles(dir))
+        Assert.Equal({Path.Combine(dir, "in", "a.mgf")}, Directory.GetFiles(Path.Combine(dir, "in")))
     End Sub
 
     <Fact>
