@@ -107,15 +107,15 @@ namespace calibration
         private void value_KeyPress(object sender, KeyPressEventArgs e)
         {
             TextBox t = (TextBox)sender;
-            if (!(Char.IsNumber(e.KeyChar)) && e.KeyChar != (char)8 && e.KeyChar != (Char)'.' && e.KeyChar != (Char)'-') //'\b'
+            if (!(Char.IsNumber(e.KeyChar)) && e.KeyChar != '\b' && e.KeyChar != '.' && e.KeyChar != '-')
             {
                 e.Handled = true;
             }
             else
             {
-                if (e.KeyChar == (Char)'.')
+                if (e.KeyChar == '.')
                 {
-                    if ((t.Text.Length == 0) || (((System.String)t.Text).Contains((Char)'.')))
+                    if ((t.Text.Length == 0) || (t.Text.Contains('.')))
                     {
                         e.Handled = true;
                     }
@@ -159,11 +159,11 @@ namespace calibration
         {
             String data = Encoding.Default.GetString(recvData, 0, recvLen).Trim('\0');
             mLog.Write(data, MsgType.Information);
-            String feild1 = "Sensor Data = ";
-            if (data.Contains(feild1))
+            String prefix = "Sensor Data = ";
+            if (data.Contains(prefix))
             {
-                int startIndex = data.IndexOf(feild1);
-                UpdateValue(data.Substring(startIndex + feild1.Length));
+                int startIndex = data.IndexOf(prefix);
+                UpdateValue(data.Substring(startIndex + prefix.Length));
              }
         }
         #endregion
