@@ -13,10 +13,10 @@ Public Class Form1
     Dim fileName As String = ""
     Dim fileExtension As String = ""
     Private Sub btn_browse_Click(sender As Object, e As EventArgs) Handles btn_browse.Click
-        Using fbd As OpenFileDialog = New OpenFileDialog
-            fbd.Multiselect = True
-            If fbd.ShowDialog = Windows.Forms.DialogResult.OK Then
-                Dim files = fbd.FileNames
+        Using ofd As OpenFileDialog = New OpenFileDialog
+            ofd.Multiselect = True
+            If ofd.ShowDialog = Windows.Forms.DialogResult.OK Then
+                Dim files = ofd.FileNames
                 For Each file In files
                     ' Selections accumulate across Browse clicks until they are calibrated.
                     globalFiles.Add(file)
